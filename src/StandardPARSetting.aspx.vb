@@ -19,7 +19,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
     Dim formatObject As New FormatClass
     Dim objInv As POSInventoryPOROModule.POSInventoryPOROModule
     Dim docData As POSInventoryPOROModule.Document_Data
-    Dim InvC As Globalization.CultureInfo
+    Dim InvC As System.Globalization.CultureInfo
 
     Dim ListLangData As New List(Of pRoMiSeLanguage.Language_Data)
 
@@ -64,7 +64,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
 
             SetLanguage()
             xUtilsFunc.FormatParam(formatObject, langID, objCnn)
-            InvC = New Globalization.CultureInfo("en-US")
+            InvC = New System.Globalization.CultureInfo("en-US")
             objInv = New POSInventoryPOROModule.POSInventoryPOROModule(objDB, objCnn, staffID, InvId, langID)
 
             docData = New POSInventoryPOROModule.Document_Data
@@ -276,7 +276,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
     Protected Sub ddlMaterialGroup_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialGroup.SelectedIndexChanged
         Dim resultTextOnChanged As String = ""
         Call LoadPrefinishMeterialDept(CInt(ddlMaterialGroup.SelectedValue))
-
+        Call DisplayPrefinshStandPAR()
     End Sub
 
     Protected Sub ddlMaterialDept_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialDept.SelectedIndexChanged
