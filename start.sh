@@ -37,5 +37,5 @@ CONF
 PATH=$PWD/stubs:$PATH MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:$site/ /socket=tcp:127.0.0.1:9000 > $run/fastcgi.log 2>&1 &
 nginx -c $run/nginx.conf
 page="http://localhost:8080/StandardPARSetting.aspx?InvenID=1&LangID=2&StaffID=2&StaffRoleID=2"
-curl -s -o /dev/null --retry 30 --retry-connrefused --retry-delay 1 --max-time 120 "$page"
+for i in $(seq 60); do curl -sf -o /dev/null "$page" && break; sleep 2; done
 echo "The site runs: $page"
