@@ -60,11 +60,12 @@ Namespace POSInventoryPOROModule
             Return objCmd
         End Function
 
-        Public Function Material_ListPrefinishMaterialGroup(ByVal docData As Document_Data, ByVal listMaterialGroup As List(Of ListMaterialGroup_Data), ByRef resultText As String) As Boolean
+        'Reads each row of the query into the list; False with the reason in resultText on failure
+        Private Function FillList(Of T)(ByVal itemList As List(Of T), ByVal readItem As Func(Of MySqlDataReader, T), ByRef resultText As String, ByVal sqlText As String, ByVal ParamArray paramValues() As Object) As Boolean
             Try
-                Using objReader As MySqlDataReader = NewCommand("SELECT MaterialGroupID, MaterialGroupName FROM materialgroup WHERE IsPrefinish=1 ORDER BY MaterialGroupID").ExecuteReader()
+                Using objReader As MySqlDataReader = NewCommand(sqlText, paramValues).ExecuteReader()
                     While objReader.Read()
-                        listMaterialGroup.Add(New ListMaterialGroup_Data With {.MaterialGroupID = objReader.GetInt32(0), .MaterialGroupName = objReader.GetString(1)})
+                        itemList.Add(readItem(objReader))
                     End While
                 End Using
                 Return True
@@ -74,18 +75,14 @@ Namespace POSInventoryPOROModule
             End Try
         End Function
 
+        Public Function Material_ListPrefinishMaterialGroup(ByVal docData As Document_Data, ByVal listMaterialGroup As List(Of ListMaterialGroup_Data), ByRef resultText As String) As Boolean
+            Return FillList(listMaterialGroup, Function(r) New ListMaterialGroup_Data With {.MaterialGroupID = r.GetInt32(0), .MaterialGroupName = r.GetString(1)}, resultText,
+                "SELECT MaterialGroupID, MaterialGroupName FROM materialgroup WHERE IsPrefinish=1 ORDER BY MaterialGroupID")
+        End Function
+
         Public Function Material_ListPrefinishMaterialDept(ByVal materialGroupID As Integer, ByVal docData As Document_Data, ByVal listMaterialDept As List(Of ListMaterialDept_Data), ByRef resultText As String) As Boolean
-            Try
-                Using objReader As MySqlDataReader = NewCommand("SELECT MaterialDeptID, MaterialDeptName FROM materialdept WHERE MaterialGroupID=@p0 ORDER BY MaterialDeptID", materialGroupID).ExecuteReader()
-                    While objReader.Read()
-                        listMaterialDept.Add(New ListMaterialDept_Data With {.MaterialDeptID = objReader.GetInt32(0), .MaterialDeptName = objReader.GetString(1)})
-                    End While
-                End Using
-                Return True
-            Catch ex As Exception
-                resultText = ex.Message
-                Return False
-            End Try
+            Return FillList(listMaterialDept, Function(r) New ListMaterialDept_Data With {.MaterialDeptID = r.GetInt32(0), .MaterialDeptName = r.GetString(1)}, resultText,
+                "SELECT MaterialDeptID, MaterialDeptName FROM materialdept WHERE MaterialGroupID=@p0 ORDER BY MaterialDeptID", materialGroupID)
         End Function
 
         'The inventory's prefinish materials of the group and department; an empty string filters nothing
@@ -118,18 +115,9 @@ Namespace POSInventoryPOROModule
 
         'The group's materials, each with the amount that the document already holds for it
         Public Function MaterialWithDocDetail_ListSelectMaterialDetail(ByVal groupOfMaterialID As String, ByVal docData As Document_Data, ByVal materialList As List(Of MaterialWithDocDetail_Data), ByRef resultText As String) As Boolean
-            Try
-                Using objReader As MySqlDataReader = NewCommand("SELECT m.MaterialID, IFNULL(d.MaterialAmount, 0) FROM materials m LEFT JOIN docdetail d ON d.MaterialID=m.MaterialID " &
-                    "AND d.DocumentType=@p1 AND d.InventoryID=@p2 WHERE m.MaterialGroupID=@p0 ORDER BY m.MaterialID", groupOfMaterialID, docData.DocumentType, docData.DocumentInventoryID).ExecuteReader()
-                    While objReader.Read()
-                        materialList.Add(New MaterialWithDocDetail_Data With {.MaterialID = objReader.GetInt32(0), .MaterialAmount = objReader.GetDecimal(1)})
-                    End While
-                End Using
-                Return True
-            Catch ex As Exception
-                resultText = ex.Message
-                Return False
-            End Try
+            Return FillList(materialList, Function(r) New MaterialWithDocDetail_Data With {.MaterialID = r.GetInt32(0), .MaterialAmount = r.GetDecimal(1)}, resultText,
+                "SELECT m.MaterialID, IFNULL(d.MaterialAmount, 0) FROM materials m LEFT JOIN docdetail d ON d.MaterialID=m.MaterialID " &
+                "AND d.DocumentType=@p1 AND d.InventoryID=@p2 WHERE m.MaterialGroupID=@p0 ORDER BY m.MaterialID", groupOfMaterialID, docData.DocumentType, docData.DocumentInventoryID)
         End Function
 
         Public Sub MaterialWithDocDetail_UpdateMaterialWithDocDetailForTransferRequest(ByVal material As MaterialWithDocDetail_Data, ByVal materialAmount As Decimal)
