@@ -40,15 +40,15 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Dim ListInvList As List(Of Shop_Data)
         Dim StrDefault As String = ""
 
-        If Not Request.QueryString("LangID") Is Nothing Then
+        If IsNumeric(Request.QueryString("LangID")) = True Then
             langID = CInt(Request.QueryString("LangID"))
         End If
 
-        If Not Request.QueryString("StaffID") Is Nothing Then
+        If IsNumeric(Request.QueryString("StaffID")) = True Then
             staffID = CInt(Request.QueryString("StaffID"))
         End If
 
-        If Not Request.QueryString("StaffRoleID") Is Nothing Then
+        If IsNumeric(Request.QueryString("StaffRoleID")) = True Then
             staffRoleID = CInt(Request.QueryString("StaffRoleID"))
         End If
 
@@ -59,7 +59,9 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
 
             ListInvList = New List(Of Shop_Data)
             ClsWebInventory.Shops.InventoryDefault(objDB, objCnn, staffRoleID, ListInvList, StrDefault)
-            InvId = CInt(Request.QueryString("InvenID"))
+            If IsNumeric(Request.QueryString("InvenID")) = True Then
+                InvId = CInt(Request.QueryString("InvenID"))
+            End If
             btnClosewindow.Attributes("onclick") = "window.close();"
 
             SetLanguage()

@@ -65,6 +65,9 @@ Public Class StandardPARSettingTests
         Assert.Equal("Sauce|Dough", Options(html, "ddlMaterialGroup"))
         Assert.Equal("Kitchen|Bar", Options(html, "ddlMaterialDept"))
         Assert.Equal({"S01|Tomato sauce|2|Box", "S02|Chili sauce||Box"}, Rows(html))
+        'Without InvenID, the numeric InventoryID chooses the inventory
+        html = New WebClient().DownloadString(PageUrl.Replace("InvenID=1", "InventoryID=2") & "2")
+        Assert.Equal({"S01|Tomato sauce||Box", "S02|Chili sauce|4|Box"}, Rows(html))
     End Sub
 
     <Fact>
