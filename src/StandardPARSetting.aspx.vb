@@ -116,7 +116,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
 
             msgCheckHQ = ListLangData(4).Lang
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
 
 
