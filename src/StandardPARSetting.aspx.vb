@@ -157,7 +157,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Dim rowIndex As Integer = 0
 
 
-        sbStr.Append("<table class=""adminlist"" cellspacing""1"">")
+        sbStr.Append("<table class=""adminlist"" cellspacing=""1"">")
         sbStr.Append("<thead>")
         sbStr.Append("<tr style=""height:30px;"">")
         sbStr.Append("<th style=""width:5%;"">#</th>")
@@ -166,7 +166,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         sbStr.Append("<th nowrap=""nowrap"" style=""width:10%;"">" & lblPAR.Text & "</th>")
         sbStr.Append("<th nowrap=""nowrap"" style=""width:10%;"">" & lblUnitName.Text & "</th>")
         sbStr.Append("</tr>")
-        sbStr.Append("<thead>")
+        sbStr.Append("</thead>")
         sbStr.Append("<tbody>")
 
         For i = 0 To Ds.Rows.Count - 1
