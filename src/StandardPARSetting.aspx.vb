@@ -79,9 +79,9 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
             If Not Page.IsPostBack Then
                 hdfTotalrecord.Value = 0
                 Call LoadPrefinishMaterialGroup()
-                Call LoadPrefinishMeterialDept(CInt(ddlMaterialGroup.SelectedValue))
+                Call LoadPrefinishMaterialDept(CInt(ddlMaterialGroup.SelectedValue))
             End If
-            DisplayPrefinshStandPAR()
+            DisplayPrefinishStandPAR()
     End Sub
     Sub SetLanguage()
         Try
@@ -122,7 +122,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
 
     End Sub
 
-    Sub DisplayPrefinshStandPAR()
+    Sub DisplayPrefinishStandPAR()
         Dim stockLevelAmount As Decimal
         Dim Ds As DataTable
         Dim i As Integer
@@ -250,7 +250,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
             ddlMaterialGroup.Items(0).Value = -1
         End If
     End Sub
-    Sub LoadPrefinishMeterialDept(ByVal materialGroupID As Integer)
+    Sub LoadPrefinishMaterialDept(ByVal materialGroupID As Integer)
         Dim materialdept As ListItem
         Dim listMaterialDept As List(Of ListMaterialDept_Data)
         Dim resultText As String = ""
@@ -277,8 +277,8 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
     End Sub
     Protected Sub ddlMaterialGroup_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialGroup.SelectedIndexChanged
         Dim resultTextOnChanged As String = ""
-        Call LoadPrefinishMeterialDept(CInt(ddlMaterialGroup.SelectedValue))
-        Call DisplayPrefinshStandPAR()
+        Call LoadPrefinishMaterialDept(CInt(ddlMaterialGroup.SelectedValue))
+        Call DisplayPrefinishStandPAR()
     End Sub
 
     Protected Sub ddlMaterialDept_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialDept.SelectedIndexChanged
@@ -304,9 +304,9 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         End If
     End Sub
     Protected Sub cmdSaveMaterial_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSaveMaterial.ServerClick
-        Call SavePrefinishStanardPAR()
+        Call SavePrefinishStandardPAR()
     End Sub
-    Sub SavePrefinishStanardPAR()
+    Sub SavePrefinishStandardPAR()
         Dim i, stockAmount As Integer
         Dim strValueLink, strTXT() As String
         Dim strPARtext As String
@@ -333,7 +333,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
                 End If
             End If
         End If
-        Call DisplayPrefinshStandPAR()
+        Call DisplayPrefinishStandPAR()
     End Sub
 
 End Class
