@@ -85,7 +85,6 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
     End Sub
     Sub SetLanguage()
         Try
-            Dim itemCount As Integer = 0
             Dim LanguageFile As String
             Dim LanguageFilePath As String
 
@@ -126,17 +125,12 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Dim stockLevelAmount As Decimal
         Dim Ds As DataTable
         Dim i As Integer
-        Dim strMessage As String
-        Dim countIndex As Integer
         Dim sbStr As StringBuilder
         Dim linkParam, showstock As String
-        Dim strOnclickError As String = ""
 
 
         Dim MaterialDeptID As String
         Dim MaterialGroupID As String
-
-        countIndex = 0
 
         If ddlMaterialGroup.SelectedValue = -1 Then
             MaterialGroupID = ""
@@ -153,7 +147,6 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Ds = objInv.PrefinishDocument_GetStandardPARSettingDataTable(MaterialGroupID, MaterialDeptID)
 
         sbStr = New StringBuilder
-        strMessage = ""
         Dim rowIndex As Integer = 0
 
 
@@ -193,7 +186,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
                 stockLevelAmount = stockLevelAmount * Ds.Rows(i).Item("UnitLargeRatio") / Ds.Rows(i).Item("UnitSmallRatio")
                 showstock = stockLevelAmount.ToString(materialFormat, InvC)
             End If
-            linkParam = CStr(Ds.Rows(i).Item("MaterialID") & ":" & Ds.Rows(i).Item("UnitLargeID") & ":" & Ds.Rows(i).Item("UnitSmallID") & ":" & Ds.Rows(i).Item("UnitSmallRatio"))
+            linkParam = Ds.Rows(i).Item("MaterialID") & ":" & Ds.Rows(i).Item("UnitLargeID") & ":" & Ds.Rows(i).Item("UnitSmallID") & ":" & Ds.Rows(i).Item("UnitSmallRatio")
 
 
             sbStr.Append("<td style=""text-align:center;""><input class=""txtMV"" name=""txtPAR_" & i & """ type=""text"" id=""txtPAR_" & i & """ style=""width:100%;"" value=""" & showstock & """><input name=""hdf_Link_" & i & """ type=""hidden"" id=""hdf_Link_" & i & """ value=""" & linkParam & """></td>")
@@ -220,8 +213,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
     End Sub
     Public Function ListSelectMaterialDetail(ByVal groupOfMaterialID As String, ByRef resultText As String) As List(Of POSInventoryPOROModule.MaterialWithDocDetail_Data)
         Dim listMaterial As New List(Of POSInventoryPOROModule.MaterialWithDocDetail_Data)
-        Dim result As Boolean
-        result = objInv.MaterialWithDocDetail_ListSelectMaterialDetail(groupOfMaterialID, docData, listMaterial, resultText)
+        objInv.MaterialWithDocDetail_ListSelectMaterialDetail(groupOfMaterialID, docData, listMaterial, resultText)
 
         Return listMaterial
     End Function
@@ -229,7 +221,6 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Dim materialGroup As ListItem
         Dim listMaterialGroup As List(Of ListMaterialGroup_Data)
         Dim resultText As String = ""
-        Dim result As String = ""
         listMaterialGroup = New List(Of ListMaterialGroup_Data)
         ddlMaterialGroup.Items.Clear() 'clear tab Group of usage
         If objInv.Material_ListPrefinishMaterialGroup(docData, listMaterialGroup, resultText) = True Then
@@ -276,7 +267,6 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         End If
     End Sub
     Protected Sub ddlMaterialGroup_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialGroup.SelectedIndexChanged
-        Dim resultTextOnChanged As String = ""
         Call LoadPrefinishMaterialDept(CInt(ddlMaterialGroup.SelectedValue))
         Call DisplayPrefinishStandPAR()
     End Sub
@@ -307,7 +297,7 @@ Partial Class Inventory_PrefinishStock_StandardPARSetting
         Call SavePrefinishStandardPAR()
     End Sub
     Sub SavePrefinishStandardPAR()
-        Dim i, stockAmount As Integer
+        Dim i As Integer
         Dim strValueLink, strTXT() As String
         Dim strPARtext As String
         Dim resultText As String = ""
